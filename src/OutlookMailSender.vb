@@ -133,11 +133,11 @@ Public Class OutlookMailSender
 
             mySR = System.IO.File.OpenText(allFilesFullPath(signIndex))
             contents = New System.Text.StringBuilder
-            ' ReadLine drops line breaks, so text split across lines is joined with no space
-            ' between.
+            ' ReadLine drops line breaks, so each line is appended with one, keeping text that is
+            ' split across lines apart.
             signLine = mySR.ReadLine()
             Do Until (signLine Is Nothing)
-                contents.Append(signLine)
+                contents.AppendLine(signLine)
                 signLine = mySR.ReadLine()
             Loop
             mySR.Close()
