@@ -142,8 +142,10 @@ Public Class OutlookMailSender
             Loop
             mySR.Close()
 
-            'Insert lines
-            Return NEW_LINE & ExtractHTMLBody(contents.ToString())
+            'Insert lines, unless the file has no body to insert
+            Dim signBody As String = ExtractHTMLBody(contents.ToString())
+            If signBody Is Nothing Then Return Nothing
+            Return NEW_LINE & signBody
         Catch ex As Exception
             Call TraceUtil.Write(ToString, ex)
             Return Nothing
